@@ -25,7 +25,7 @@ End Class
 Public Class oath_user
     Public Shared Function checkUser(ByVal user_name As String, ByVal user_password As String) As Boolean
         Dim user_xml As New Xml.XmlDocument
-        user_xml.Load(HttpContext.Current.Server.MapPath("\config\user.xml"))
+        user_xml.Load(HttpContext.Current.Server.MapPath("/config/user.xml"))
         Dim user_count As Integer = user_xml.SelectSingleNode("UserList").SelectNodes("user").Count - 1
         Dim xmlUserName As String
         Dim xmlUserPassword As String
@@ -43,7 +43,7 @@ Public Class oath_user
     End Function
     Public Shared Function checkerUserName(ByVal user_name As String) As Boolean
         Dim user_xml As New Xml.XmlDocument
-        user_xml.Load(HttpContext.Current.Server.MapPath("\config\user.xml"))
+        user_xml.Load(HttpContext.Current.Server.MapPath("/config/user.xml"))
         Dim user_count As Integer = user_xml.SelectSingleNode("UserList").SelectNodes("user").Count - 1
         Dim xmlUserName As String
         Dim i As Integer
@@ -57,7 +57,7 @@ Public Class oath_user
     End Function
     Public Shared Function checkCode(ByVal code As String) As Boolean
         Dim user_xml As New Xml.XmlDocument
-        user_xml.Load(HttpContext.Current.Server.MapPath("\config\user.xml"))
+        user_xml.Load(HttpContext.Current.Server.MapPath("/config/user.xml"))
         Dim code_count As Integer = user_xml.SelectSingleNode("UserList").SelectNodes("reg").Count - 1
         Dim xmlCode As String
         Dim i As Integer
@@ -74,7 +74,7 @@ Public Class oath_user
         Try
             Dim xmlCode As String
             Dim user_xml As New Xml.XmlDocument
-            user_xml.Load(HttpContext.Current.Server.MapPath("\config\user.xml"))
+            user_xml.Load(HttpContext.Current.Server.MapPath("/config/user.xml"))
             Dim UserList As Xml.XmlNode = user_xml.SelectSingleNode("UserList")
             Dim xmlChildNode_user As Xml.XmlElement
             xmlChildNode_user = user_xml.CreateElement("user")
@@ -89,7 +89,7 @@ Public Class oath_user
                     End If
                 Next
             End If
-            user_xml.Save(HttpContext.Current.Server.MapPath("\config\user.xml"))
+            user_xml.Save(HttpContext.Current.Server.MapPath("/config/user.xml"))
         Catch ex As Exception
             Throw New Exception(ex.Message)
         End Try
