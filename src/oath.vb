@@ -70,29 +70,33 @@ Public Class oath_user
         Return False
     End Function
 
+    Private Shared ReadOnly userLock As New Object
+
     Public Shared Sub addUser(ByVal userName As String, ByVal userPasss As String, Optional ByVal regCode As String = "")
-        Try
-            Dim xmlCode As String
-            Dim user_xml As New Xml.XmlDocument
-            user_xml.Load(HttpContext.Current.Server.MapPath("/config/user.xml"))
-            Dim UserList As Xml.XmlNode = user_xml.SelectSingleNode("UserList")
-            Dim xmlChildNode_user As Xml.XmlElement
-            xmlChildNode_user = user_xml.CreateElement("user")
-            xmlChildNode_user.SetAttribute("name", userName)
-            xmlChildNode_user.SetAttribute("password", userPasss)
-            UserList.AppendChild(xmlChildNode_user)
-            If regCode <> "" Then
-                For i As Integer = user_xml.SelectSingleNode("UserList").SelectNodes("reg").Count - 1 To 0 Step -1
-                    xmlCode = user_xml.SelectSingleNode("UserList").SelectNodes("reg")(i).Attributes("code").Value
-                    If xmlCode = regCode Then
-                        user_xml.SelectSingleNode("UserList").RemoveChild(user_xml.SelectSingleNode("UserList").SelectNodes("reg")(i))
-                    End If
-                Next
-            End If
-            user_xml.Save(HttpContext.Current.Server.MapPath("/config/user.xml"))
-        Catch ex As Exception
-            Throw New Exception(ex.Message)
-        End Try
+        SyncLock userLock
+            Try
+                Dim xmlCode As String
+                Dim user_xml As New Xml.XmlDocument
+                user_xml.Load(HttpContext.Current.Server.MapPath("/config/user.xml"))
+                Dim UserList As Xml.XmlNode = user_xml.SelectSingleNode("UserList")
+                Dim xmlChildNode_user As Xml.XmlElement
+                xmlChildNode_user = user_xml.CreateElement("user")
+                xmlChildNode_user.SetAttribute("name", userName)
+                xmlChildNode_user.SetAttribute("password", userPasss)
+                UserList.AppendChild(xmlChildNode_user)
+                If regCode <> "" Then
+                    For i As Integer = user_xml.SelectSingleNode("UserList").SelectNodes("reg").Count - 1 To 0 Step -1
+                        xmlCode = user_xml.SelectSingleNode("UserList").SelectNodes("reg")(i).Attributes("code").Value
+                        If xmlCode = regCode Then
+                            user_xml.SelectSingleNode("UserList").RemoveChild(user_xml.SelectSingleNode("UserList").SelectNodes("reg")(i))
+                        End If
+                    Next
+                End If
+                user_xml.Save(HttpContext.Current.Server.MapPath("/config/user.xml"))
+            Catch ex As Exception
+                Throw New Exception(ex.Message)
+            End Try
+        End SyncLock
     End Sub
 
 End Class
