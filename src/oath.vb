@@ -13,11 +13,11 @@ Public Class oath_enc
         Return encryptedPassword
     End Function
     Public Shared Function strEncrypt(ByVal PasswordString As String) As String
-        Dim encryptedPassword As String = Convert.ToBase64String(System.Text.ASCIIEncoding.Default.GetBytes(PasswordString))
+        Dim encryptedPassword As String = Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(PasswordString))
         Return encryptedPassword
     End Function
     Public Shared Function strDecrypt(ByVal PasswordString As String) As String
-        Dim encryptedPassword As String = System.Text.ASCIIEncoding.Default.GetString(Convert.FromBase64String(PasswordString))
+        Dim encryptedPassword As String = System.Text.Encoding.Default.GetString(Convert.FromBase64String(PasswordString))
         Return encryptedPassword
     End Function
 End Class
