@@ -13,12 +13,10 @@ Public Class oath_enc
         Return encryptedPassword
     End Function
     Public Shared Function strEncrypt(ByVal PasswordString As String) As String
-        Dim encryptedPassword As String = Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(PasswordString))
-        Return encryptedPassword
+        Return Convert.ToBase64String(System.Text.Encoding.Default.GetBytes(PasswordString))
     End Function
     Public Shared Function strDecrypt(ByVal PasswordString As String) As String
-        Dim encryptedPassword As String = System.Text.Encoding.Default.GetString(Convert.FromBase64String(PasswordString))
-        Return encryptedPassword
+        Return System.Text.Encoding.Default.GetString(Convert.FromBase64String(PasswordString))
     End Function
 End Class
 
